@@ -107,6 +107,8 @@ Public MustInherit Class FormTest
 
     Protected Function OpenForm() As Form1
         Form = New Form1()
+        Form.StartPosition = FormStartPosition.Manual
+        Form.Location = New Drawing.Point(0, 0)
         Form.Show()
         Pump()
         Return Form
@@ -131,7 +133,7 @@ Public MustInherit Class FormTest
     ''' The rows of a grid as "attribute=value", the new-row placeholder left out.
     ''' </summary>
     Protected Shared Function GridRows(ByVal Grid As DataGridView) As String()
-        Return Grid.Rows.Cast(Of DataGridViewRow)().Where(Function(Row) Not Row.IsNewRow).Select(Function(Row) Row.Cells(0).Value & "=" & Row.Cells(1).Value).ToArray()
+        Return Grid.Rows.Cast(Of DataGridViewRow)().Where(Function(Row) Not Row.IsNewRow).Select(Function(Row) String.Concat(Row.Cells(0).Value, "=", Row.Cells(1).Value)).ToArray()
     End Function
 
     ''' <summary>
