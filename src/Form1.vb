@@ -626,6 +626,9 @@ Public Class Form1
 
         ' Fom closing. Check what has happenned before exiting.
 
+        ' Commits an edit still open in its cell, so that it counts as a change where the grid
+        ' raises no CurrentCellDirtyStateChanged while the user types (Mono).
+        EditGrid.EndEdit()
         If blEditGridChanged = True Then
             If MsgBox("Are you sure you wish to close without saving?", vbYesNo) = vbNo Then
                 ' Cancelling keeps the form open with the unsaved edit.

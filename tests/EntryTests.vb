@@ -140,10 +140,12 @@ Public Class EntryTests
     End Sub
 
     <Test>
-    Public Sub CloseAsksAboutUnsavedEdits()
+    Public Sub CloseAsksAboutAnEditStillOpen()
         OpenForm()
         Form.NewButton.PerformClick()
-        SetEditValue("Port", "7000")
+        Form.EditGrid.CurrentCell = Form.EditGrid.Rows(0).Cells(1)
+        Form.EditGrid.BeginEdit(True)
+        Form.EditGrid.EditingControl.Text = "7000"
         Answers.Enqueue(DialogResult.No)
         Form.Close()
 
