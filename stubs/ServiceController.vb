@@ -1,7 +1,7 @@
 ' Stand-in for the Windows service control manager's client class, for machines that have none.
 ' A service is a key under HKLM\SYSTEM\CurrentControlSet\Services holding its DisplayName and the
 ' ImagePath command line; a started service is the process that ImagePath launches, and its
-' ProcessId value is kept in that key so that later runs still find it.
+' ProcessId and ProcessStarted values are kept in that key so that later runs still find it.
 Imports Microsoft.Win32
 
 Namespace Global.System.ServiceProcess
@@ -70,6 +70,7 @@ Namespace Global.System.ServiceProcess
             Dim CommandLine As String() = ServiceKey.GetValue("ImagePath").ToString().Trim().Split(New Char() {" "c}, 2)
             Dim Server As Process = Process.Start(CommandLine(0), If(CommandLine.Length > 1, CommandLine(1), ""))
             ServiceKey.SetValue("ProcessId", Server.Id.ToString())
+            ServiceKey.SetValue("ProcessStarted", Server.StartTime.Ticks.ToString())
             ServiceKey.Flush()
         End Sub
 
@@ -89,16 +90,23 @@ Namespace Global.System.ServiceProcess
             Return ServiceKey
         End Function
 
+        ''' <summary>
+        ''' The process that Start launched, while it lives; a process that has since been given
+        ''' the same id does not count.
+        ''' </summary>
         Private Function ServerProcess() As Process
-            Dim ProcessId As Object = OpenServiceKey(False).GetValue("ProcessId")
-            If ProcessId Is Nothing Then
-                Return Nothing
+            Dim ServiceKey As RegistryKey = OpenServiceKey(False)
+            Dim ProcessId As Object = ServiceKey.GetValue("ProcessId")
+            If ProcessId IsNot Nothing Then
+                Try
+                    Dim Server As Process = Process.GetProcessById(CInt(ProcessId))
+                    If Server.StartTime.Ticks.ToString() = ServiceKey.GetValue("ProcessStarted").ToString() Then
+                        Return Server
+                    End If
+                Catch e As ArgumentException
+                End Try
             End If
-            Try
-                Return Process.GetProcessById(CInt(ProcessId))
-            Catch e As ArgumentException
-                Return Nothing
-            End Try
+            Return Nothing
         End Function
 
     End Class
