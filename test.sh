@@ -7,5 +7,5 @@ dotnet build stubs/RegStub/RegStub.vbproj
 dotnet build tests/WindowsApplication2.Tests.vbproj
 rm -rf tests/registry
 export MONO_REGISTRY_PATH=$PWD/tests/registry MONO_IOMAP=all TEMP=/tmp/ PATH=$PWD/stubs:$PATH
-runner=(mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.22.0/tools/nunit3-console.exe" --inprocess --noresult "$@" tests/bin/Debug/net48/WindowsApplication2.Tests.dll)
+runner=(mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.22.0/tools/nunit3-console.exe" --inprocess "$@" tests/bin/Debug/net48/WindowsApplication2.Tests.dll)
 if [ -z "$DISPLAY" ]; then xvfb-run -a -s "-screen 0 1280x1024x24" "${runner[@]}"; else "${runner[@]}"; fi

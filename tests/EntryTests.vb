@@ -53,10 +53,8 @@ Public Class EntryTests
     <Test>
     Public Sub SaveWritesTheEntryAndShowsIt()
         OpenForm()
-        Form.NewButton.PerformClick()
-        SetEditValue("Port", "7000")
+        NewEntry("7000", "DSN7")
         SetEditValue("Description", "Test")
-        SetEditValue("TargetDSN", "DSN7")
         Answers.Enqueue(DialogResult.No)
         Form.SaveButton.PerformClick()
 
@@ -75,9 +73,7 @@ Public Class EntryTests
     <TestCase("targetdsn", "Other", "There is more than one row with the attribute : targetdsn")>
     Public Sub SaveRefusesAnInvalidEntry(ByVal Attribute As String, ByVal Value As String, ByVal Message As String)
         OpenForm()
-        Form.NewButton.PerformClick()
-        SetEditValue("Port", "7000")
-        SetEditValue("TargetDSN", "DSN7")
+        NewEntry("7000", "DSN7")
         SetEditValue(Attribute, Value)
         Form.SaveButton.PerformClick()
 
@@ -88,9 +84,7 @@ Public Class EntryTests
     <Test>
     Public Sub SaveRefusesTooFewRows()
         OpenForm()
-        Form.NewButton.PerformClick()
-        SetEditValue("Port", "7000")
-        SetEditValue("TargetDSN", "DSN7")
+        NewEntry("7000", "DSN7")
         While Form.EditGrid.Rows.Count > 3
             Form.EditGrid.Rows.RemoveAt(1)
         End While
@@ -104,9 +98,7 @@ Public Class EntryTests
     Public Sub SaveAsksBeforeReplacingAnEntry()
         WriteEntry("5000", "TargetDSN", "SalesDSN", "64Bit", "N")
         OpenForm()
-        Form.NewButton.PerformClick()
-        SetEditValue("Port", "5000")
-        SetEditValue("TargetDSN", "Other")
+        NewEntry("5000", "Other")
         Answers.Enqueue(DialogResult.No)
         Form.SaveButton.PerformClick()
 

@@ -150,6 +150,15 @@ Public MustInherit Class FormTest
     End Sub
 
     ''' <summary>
+    ''' Clicks New and fills in the template's Port and TargetDSN.
+    ''' </summary>
+    Protected Sub NewEntry(ByVal Port As String, ByVal TargetDSN As String)
+        Form.NewButton.PerformClick()
+        SetEditValue("Port", Port)
+        SetEditValue("TargetDSN", TargetDSN)
+    End Sub
+
+    ''' <summary>
     ''' Mono shows message boxes and file dialogs as forms of its own; this answers them from their
     ''' modal loops.
     ''' </summary>

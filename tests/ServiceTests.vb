@@ -57,9 +57,7 @@ Public Class ServiceTests
         OpenForm()
         Form.StartServ64.PerformClick()
         Dim Before As Integer = ServerProcessId(Service64)
-        Form.NewButton.PerformClick()
-        SetEditValue("Port", "7000")
-        SetEditValue("TargetDSN", "DSN7")
+        NewEntry("7000", "DSN7")
         Answers.Enqueue(DialogResult.Yes)
         Form.SaveButton.PerformClick()
 
