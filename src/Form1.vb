@@ -46,6 +46,7 @@ Public Class Form1
                 ' calls Application.Exit.
                 If WriteLog("TDSS Logging Started") <> 0 Then
                     Application.Exit()
+                    Exit Sub
                 End If
 
                 blIsLog = True
@@ -104,7 +105,9 @@ Public Class Form1
 
         ' Check is 32 bit TDS Service Stopped  or Running
 
-        If ServiceStaus("Valdalor TDS Server") = 0 Then
+        If intRetCode <> 0 Then
+            labService32.Text = "Not Available"
+        ElseIf ServiceStaus("Valdalor TDS Server") = 0 Then
             labService32.Text = "Running"
             If blIsLog Then
                 WriteLog("32-bit Service Running")
@@ -217,10 +220,9 @@ Public Class Form1
             Dim dtDataTable As DataTable = New DataTable()
             Dim NewKey As RegistryKey = Registry.LocalMachine.OpenSubKey(StartReg & RegText)
 
-            ' The name changes only once a second, and hh is the 12-hour clock. When it equals
-            ' LastTableName, the block below is skipped and the grid keeps the table already
-            ' shown.
-            Dim strTableName As String = "TDSS_" & Format(Now(), "hhmmss")
+            ' Each draw names its table by the clock's ticks, so the name differs from
+            ' LastTableName and the block below replaces the table already shown.
+            Dim strTableName As String = "TDSS_" & Now().Ticks
             If strTableName <> LastTableName Then
                 ' DataSet1 holds only the current table. The previous one is removed and the grid
                 ' unbound before the new table is added.
@@ -456,10 +458,10 @@ Public Class Form1
         ' Attribute names must be unique ignoring case, since registry value names are
         ' case-insensitive.
         For x = 0 To EditGridIn.RowCount - 2
-            strChkStr = LCase(EditGridIn.Rows(x).Cells(0).Value.ToString())
+            strChkStr = LCase(Convert.ToString(EditGridIn.Rows(x).Cells(0).Value))
             If Len(strChkStr) > 0 Then
                 For y = x + 1 To EditGridIn.RowCount - 2
-                    If strChkStr = LCase(EditGridIn.Rows(y).Cells(0).Value.ToString()) Then
+                    If strChkStr = LCase(Convert.ToString(EditGridIn.Rows(y).Cells(0).Value)) Then
                         MsgBox("There is more than one row with the attribute : " & strChkStr, vbCritical)
                         If blIsLog Then
                             WriteLog("Duplicate attribute : " & strChkStr)
@@ -489,11 +491,11 @@ Public Class Form1
 
 
         ' Now create new entry in Edit Grid
-        Registry.LocalMachine.CreateSubKey(strNewRegPortPath)
+        Dim NewRegKey As RegistryKey = Registry.LocalMachine.CreateSubKey(strNewRegPortPath)
         Dim strRegName As String
         Dim strRegVal As String
         For x = 0 To EditGridIn.RowCount - 2
-            strRegName = EditGridIn.Rows(x).Cells(0).Value.ToString()
+            strRegName = Convert.ToString(EditGridIn.Rows(x).Cells(0).Value)
             strRegVal = ""
             If Not EditGridIn.Rows(x).Cells(1).Value Is Nothing Then
                 strRegVal = EditGridIn.Rows(x).Cells(1).Value.ToString()
@@ -503,10 +505,11 @@ Public Class Form1
                 If LCase(strRegName) <> "port" Then
                     ' Rows with an empty attribute name are skipped; an empty value is stored as
                     ' "".
-                    Registry.LocalMachine.OpenSubKey(strNewRegPortPath, True).SetValue(strRegName, strRegVal)
+                    NewRegKey.SetValue(strRegName, strRegVal)
                 End If
             End If
         Next
+        NewRegKey.Close()
 
         If blIsLog Then
             WriteLog("Registry Written")
@@ -526,7 +529,7 @@ Public Class Form1
                         intRetCode = ServiceStart("Valdalor TDS Server")
                     End If
                 End If
-            Else
+            ElseIf Not labService32.Text.Equals("Not Available") Then
                 intRetCode = MsgBox("Do you wish to start the 32-bit service to implement your changes ?", vbYesNo)
                 If intRetCode = vbYes Then
                     intRetCode = ServiceStart("Valdalor TDS Server")
@@ -570,11 +573,11 @@ Public Class Form1
         Dim intCount As Integer
         GetAttrVal = ""
         For intCount = 0 To sourceGrid.RowCount - 2
-            If sourceGrid.Rows(intCount).Cells(0).Value.ToString() Is Nothing Then
+            If sourceGrid.Rows(intCount).Cells(0).Value Is Nothing Then
 
             Else
                 If LCase(AttrName) = LCase(sourceGrid.Rows(intCount).Cells(0).Value.ToString()) Then
-                    GetAttrVal = sourceGrid.Rows(intCount).Cells(1).Value.ToString()
+                    GetAttrVal = Convert.ToString(sourceGrid.Rows(intCount).Cells(1).Value)
                     ' Setting the counter past the upper bound ends the For loop after the first
                     ' match.
                     intCount = sourceGrid.RowCount
@@ -759,10 +762,10 @@ Public Class Form1
                     intReturnCode = -1
                 End Try
 
-                ' Try for a minute to check if service is started
+                ' Try for a minute to check if service is started, unless Start threw
                 dateToQuitLoop = DateAdd(DateInterval.Minute, 1, Now())
                 ' DateDiff stays negative while Now is still before the deadline.
-                While DateDiff(DateInterval.Second, dateToQuitLoop, Now()) < 0
+                While intReturnCode = 0 And DateDiff(DateInterval.Second, dateToQuitLoop, Now()) < 0
                     sc.Refresh()
                     If sc.Status.Equals(ServiceControllerStatus.Running) Then
                         Exit While
@@ -838,10 +841,10 @@ Public Class Form1
                 intReturnCode = -1
             End Try
 
-            ' Try for up to 2 minutes to stop the service
+            ' Try for up to 2 minutes to stop the service, unless Stop threw
 
             dateToQuitLoop = DateAdd(DateInterval.Minute, 2, Now())
-            While DateDiff(DateInterval.Second, dateToQuitLoop, Now()) < 0
+            While intReturnCode = 0 And DateDiff(DateInterval.Second, dateToQuitLoop, Now()) < 0
                 sc.Refresh()
                 If sc.Status.Equals(ServiceControllerStatus.Stopped) Then
                     Exit While
@@ -1014,15 +1017,13 @@ Public Class Form1
         ' Standard dialogue box with specified filter and return name
 
         DialogBox.Filter = "Registration Files (*.reg)|*.reg|Text file (*.txt)|*.txt"
-        ' Once a file is chosen, the whole StartReg tree is deleted before reg.exe runs, so
-        ' afterwards the registry holds only what the file restores.
+        ' Once reg.exe has taken the chosen file, the whole StartReg tree is deleted and the file
+        ' imported again, so afterwards the registry holds only what the file restores.
         If DialogBox.ShowDialog() = DialogResult.OK Then
             strFileName = DialogBox.FileName
             strParm = "/C reg.exe import " & Chr(34) & strFileName & Chr(34)
 
             ' If 64-bit is available snapshot both sets of registry settings for 32 and 64 bit
-
-            Registry.LocalMachine.DeleteSubKeyTree(StartReg)
 
             ' Uses the same /reg:32 rule as export, so import writes the view that export read.
             If Not labService64.Text = "Not Available" Then
@@ -1038,6 +1039,14 @@ Public Class Form1
                 .StartInfo.UseShellExecute = False
                 .StartInfo.RedirectStandardOutput = True
                 .StartInfo.CreateNoWindow = True
+                .Start()
+                .WaitForExit()
+                ' A file that reg.exe refuses leaves the current entries as they were.
+                If .ExitCode <> 0 Then
+                    MsgBox("Registry Details could not be imported from : " & strFileName, vbCritical)
+                    Exit Sub
+                End If
+                Registry.LocalMachine.DeleteSubKeyTree(StartReg)
                 .Start()
                 .WaitForExit()
             End With
@@ -1198,7 +1207,7 @@ Public Class Form1
                 ' Kept in a field because the menu's click event carries no row.
                 EditRowIndex = RowIndex
 
-                Dim AttrName As String = EditGrid.Rows(RowIndex).Cells(0).Value.ToString()
+                Dim AttrName As String = Convert.ToString(EditGrid.Rows(RowIndex).Cells(0).Value)
 
                 Dim NewEditMenu As New ContextMenuStrip()
 

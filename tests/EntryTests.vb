@@ -7,12 +7,17 @@ Public Class EntryTests
     <Test>
     Public Sub SelectingAnEntryShowsItsValues()
         WriteEntry("5000", "Description", "Sales", "TargetDSN", "SalesDSN", "64Bit", "N")
+        WriteEntry("6000", "TargetDSN", "StockDSN", "64Bit", "Y")
         OpenForm()
         SelectEntry("5000 : Sales")
 
         Assert.That(GridRows(Form.DataGridView1), [Is].EquivalentTo({"Port=5000", "Description=Sales", "TargetDSN=SalesDSN", "64Bit=N"}))
         Assert.That(GridRows(Form.DataGridView1)(0), [Is].EqualTo("Port=5000"))
         Assert.That(Form.EditButton.Enabled And Form.DeleteButton.Enabled)
+
+        SelectEntry("6000")
+
+        Assert.That(GridRows(Form.DataGridView1), [Is].EquivalentTo({"Port=6000", "TargetDSN=StockDSN", "64Bit=Y"}))
     End Sub
 
     <Test>
@@ -68,6 +73,7 @@ Public Class EntryTests
     <TestCase("Port", "", "You must have a Port attribute and value.")>
     <TestCase("Port", "80", "Port value should be between 512 and 65535.")>
     <TestCase("TargetDSN", "", "You must have a TargetDSN attribute and value.")>
+    <TestCase("TargetDSN", Nothing, "You must have a TargetDSN attribute and value.")>
     <TestCase("64Bit", "YN", "The attribute 64Bit needs to be set to a Y or N.")>
     <TestCase("64Bit", "X", "The attribute 64bit needs to be set to a Y or N.")>
     <TestCase("targetdsn", "Other", "There is more than one row with the attribute : targetdsn")>
@@ -79,6 +85,19 @@ Public Class EntryTests
 
         Assert.That(Messages, [Is].EqualTo({Message}))
         Assert.That(Registry.LocalMachine.OpenSubKey(Entries).GetSubKeyNames(), [Is].Empty)
+    End Sub
+
+    <Test>
+    Public Sub SaveSkipsARowWithNoAttribute()
+        OpenForm()
+        NewEntry("7000", "DSN7")
+        Form.EditGrid.Rows.RemoveAt(2)
+        Form.EditGrid.Rows.Add(Nothing, "Orphan")
+        Form.EditGrid.Rows.Add("TargetDSN", "DSN7")
+        Answers.Enqueue(DialogResult.No)
+        Form.SaveButton.PerformClick()
+
+        Assert.That(ReadEntry("7000"), [Is].EqualTo("64Bit=Y; Collation=; Description=; LogFile=; SortId=; TargetDSN=DSN7"))
     End Sub
 
     <Test>
@@ -123,12 +142,13 @@ Public Class EntryTests
     Public Sub RightClickDeletesAnEditRow()
         OpenForm()
         Form.NewButton.PerformClick()
-        Dim Cell As Drawing.Rectangle = Form.EditGrid.GetCellDisplayRectangle(0, 1, False)
+        Form.EditGrid.Rows.Add(Nothing, "Orphan")
+        Dim Cell As Drawing.Rectangle = Form.EditGrid.GetCellDisplayRectangle(0, 7, False)
         Dim Click As Drawing.Point = Form.EditGrid.PointToScreen(New Drawing.Point(Cell.X + 10, Cell.Y + Cell.Height \ 2))
         Xdotool("mousemove " & Click.X & " " & Click.Y & " click 3")
         Xdotool("mousemove " & Click.X + 30 & " " & Click.Y + 12 & " click 1")
 
-        Assert.That(GridRows(Form.EditGrid), [Is].EqualTo({"Port=", "TargetDSN=", "64Bit=Y", "LogFile=", "SortId=", "Collation="}))
+        Assert.That(GridRows(Form.EditGrid), [Is].EqualTo({"Port=", "Description=", "TargetDSN=", "64Bit=Y", "LogFile=", "SortId=", "Collation="}))
     End Sub
 
     <Test>

@@ -47,6 +47,20 @@ Public Class LoadTests
     End Sub
 
     <Test>
+    Public Sub WithOnlyTheX64ServiceThe32BitOneIsNotAvailable()
+        DeleteKey(Services & "\" & Service32)
+        OpenForm()
+        NewEntry("5000", "SalesDSN")
+        SetEditValue("64Bit", "N")
+        Form.SaveButton.PerformClick()
+
+        Assert.That(Messages, [Is].Empty)
+        Assert.That(ReadEntry("5000"), [Does].Contain("TargetDSN=SalesDSN"))
+        Assert.That({Form.labService32.Text, Form.labService64.Text}, [Is].EqualTo({"Not Available", "Stopped"}))
+        Assert.That({Form.StartServ32.Enabled, Form.StopServ32.Enabled, Form.StartServ64.Enabled}, [Is].EqualTo({False, False, True}))
+    End Sub
+
+    <Test>
     Public Sub StartWithLogFileLogsTheServices()
         Dim LogFile As String = IO.Path.Combine(TestContext.CurrentContext.TestDirectory, "tdss test.log")
         IO.File.Delete(LogFile)

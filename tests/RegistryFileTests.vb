@@ -29,4 +29,18 @@ Public Class RegistryFileTests
         Assert.That(TreeEntries(), [Is].EquivalentTo({"5000 : Sales", "6000"}))
     End Sub
 
+    <Test>
+    Public Sub ImportOfAFileRegExeRefusesKeepsTheEntries()
+        WriteEntry("5000", "TargetDSN", "SalesDSN", "64Bit", "N")
+        Dim FileName As String = IO.Path.Combine(TestContext.CurrentContext.TestDirectory, "notes.txt")
+        IO.File.WriteAllText(FileName, "Not a registry file")
+        OpenForm()
+        DialogFileName = FileName
+        Form.ButtonImport.PerformClick()
+
+        Assert.That(Messages, [Is].EqualTo({"Are you sure you wish to replace your current registry entries?", "Registry Details could not be imported from : " & FileName}))
+        Assert.That(ReadEntry("5000"), [Is].EqualTo("64Bit=N; TargetDSN=SalesDSN"))
+        Assert.That(TreeEntries(), [Is].EqualTo({"5000"}))
+    End Sub
+
 End Class

@@ -1,6 +1,6 @@
 ' Stand-in for Windows' reg.exe on this machine's registry: "import FILE" and "export KEY FILE" of
-' HKEY_LOCAL_MACHINE keys with string values, in .reg text. /reg:32 is accepted and ignored, as
-' this registry has only one view.
+' HKEY_LOCAL_MACHINE keys with string values, in .reg text; import refuses a file without the .reg
+' header. /reg:32 is accepted and ignored, as this registry has only one view.
 Imports Microsoft.Win32
 Imports System.IO
 
@@ -11,6 +11,10 @@ Module RegStub
     Function Main(ByVal Args As String()) As Integer
         Select Case LCase(Args(0))
             Case "import"
+                If File.ReadLines(Args(1)).FirstOrDefault() <> "Windows Registry Editor Version 5.00" Then
+                    Console.Error.WriteLine("ERROR: The file is not a registry script.")
+                    Return 1
+                End If
                 Import(Args(1))
             Case "export"
                 Using Writer As New StreamWriter(Args(2), False, System.Text.Encoding.Unicode)
