@@ -7,18 +7,19 @@ Imports System.IO
 Module RegStub
 
     Private Const Machine As String = "HKEY_LOCAL_MACHINE\"
+    Private Const Header As String = "Windows Registry Editor Version 5.00"
 
     Function Main(ByVal Args As String()) As Integer
         Select Case LCase(Args(0))
             Case "import"
-                If File.ReadLines(Args(1)).FirstOrDefault() <> "Windows Registry Editor Version 5.00" Then
+                If File.ReadLines(Args(1)).FirstOrDefault() <> Header Then
                     Console.Error.WriteLine("ERROR: The file is not a registry script.")
                     Return 1
                 End If
                 Import(Args(1))
             Case "export"
                 Using Writer As New StreamWriter(Args(2), False, System.Text.Encoding.Unicode)
-                    Writer.WriteLine("Windows Registry Editor Version 5.00")
+                    Writer.WriteLine(Header)
                     Export(Writer, Args(1).Substring(Machine.Length))
                 End Using
             Case Else
