@@ -39,8 +39,8 @@ Public Class Form1
         ' logging off.
         If CLArgs.Count = 3 Then
             ' Check for logging parameter in command line
-            If LCase(CLArgs(1).ToString()) = "-l" Then
-                LogFileName = CLArgs(2).ToString()
+            If LCase(CLArgs(1)) = "-l" Then
+                LogFileName = CLArgs(2)
 
                 ' Logging is switched on only after this first write succeeds; a failed write
                 ' calls Application.Exit.
@@ -1090,7 +1090,7 @@ Public Class Form1
 
         Dim TreeViewHolder As RegistryKey
 
-        Dim valueName As [String]
+        Dim valueName As String
         For Each strKeyName As String In Registry.LocalMachine.OpenSubKey(StartReg).GetSubKeyNames()
             TreeViewHolder = Registry.LocalMachine.OpenSubKey(StartReg & strKeyName)
             For Each valueName In TreeViewHolder.GetValueNames()
@@ -1215,7 +1215,7 @@ Public Class Form1
 
                 NewEditMenu.Items.Add("Delete row - " & AttrName)
                 ' A new menu and handler are created on every right click.
-                AddHandler NewEditMenu.ItemClicked, New ToolStripItemClickedEventHandler(AddressOf ContextEditClick)
+                AddHandler NewEditMenu.ItemClicked, AddressOf ContextEditClick
                 NewEditMenu.Show(EditGrid, New Point(e.X, e.Y))
             End If
         End If
@@ -1246,7 +1246,7 @@ Public Class Form1
             End If
 
             ' hh is the 12-hour clock with no AM/PM marker.
-            LogWriter.WriteLine((Format(Now(), "hh:mm:ss") & " : " & LogMessage))
+            LogWriter.WriteLine(Format(Now(), "hh:mm:ss") & " : " & LogMessage)
             LogWriter.Close()
             WriteLog = 0
 
