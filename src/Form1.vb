@@ -77,8 +77,6 @@ Public Class Form1
         End If
 
         'Map the registry into a TreeView
-        Dim NewTreeNode As New TreeNode("TDSS Config")
-
         Dim TreeViewHolder As RegistryKey = Registry.LocalMachine.OpenSubKey(StartReg)
 
         Dim NewParentNode As New System.Windows.Forms.TreeNode("TDSS Config Ports")
@@ -155,7 +153,6 @@ Public Class Form1
     Private Function CreateNodes(ByVal vParentNode As System.Windows.Forms.TreeNode, ByVal vRegKey As RegistryKey) As System.Windows.Forms.TreeNode
         'This function recursively creates nodes for our treeview.
         'Visit all the SubKeys on our list
-        Dim SubKeyNode As System.Windows.Forms.TreeNode
         Dim blnRetCode As String
         ' Only the direct subkeys of StartReg appear, each as "name" or "name : description".
         ' DrawViewGrid parses that text, so the separator must stay " : ".
@@ -171,7 +168,7 @@ Public Class Form1
             If Len(blnRetCode) = 0 Then
                 vParentNode.Nodes.Add(SubKeyName)
             Else
-                SubKeyNode = vParentNode.Nodes.Add(SubKeyName & " : " & blnRetCode)
+                vParentNode.Nodes.Add(SubKeyName & " : " & blnRetCode)
             End If
         Next
         Return vParentNode
@@ -354,13 +351,12 @@ Public Class Form1
         ' Save processing
         ' Some testing carried out to test whether entry is valid or not
 
-        Dim EditGridIn As DataGridView = EditGrid
         Dim x, y As Integer
 
         ' EditGrid allows user-added rows, so RowCount includes the empty new row at the end.
         ' Fewer than 4 means fewer than three real rows, and the loops below stop at RowCount - 2
         ' for the same reason.
-        If EditGridIn.RowCount < 4 Then
+        If EditGrid.RowCount < 4 Then
             MsgBox("Too few attributes to be able to process this request ( Port,  DSN and 64Bit) are required.", vbCritical)
             If blIsLog Then
                 WriteLog("Missing Attribute.")
@@ -457,11 +453,11 @@ Public Class Form1
 
         ' Attribute names must be unique ignoring case, since registry value names are
         ' case-insensitive.
-        For x = 0 To EditGridIn.RowCount - 2
-            strChkStr = LCase(Convert.ToString(EditGridIn.Rows(x).Cells(0).Value))
+        For x = 0 To EditGrid.RowCount - 2
+            strChkStr = LCase(Convert.ToString(EditGrid.Rows(x).Cells(0).Value))
             If Len(strChkStr) > 0 Then
-                For y = x + 1 To EditGridIn.RowCount - 2
-                    If strChkStr = LCase(Convert.ToString(EditGridIn.Rows(y).Cells(0).Value)) Then
+                For y = x + 1 To EditGrid.RowCount - 2
+                    If strChkStr = LCase(Convert.ToString(EditGrid.Rows(y).Cells(0).Value)) Then
                         MsgBox("There is more than one row with the attribute : " & strChkStr, vbCritical)
                         If blIsLog Then
                             WriteLog("Duplicate attribute : " & strChkStr)
@@ -494,11 +490,11 @@ Public Class Form1
         Dim NewRegKey As RegistryKey = Registry.LocalMachine.CreateSubKey(strNewRegPortPath)
         Dim strRegName As String
         Dim strRegVal As String
-        For x = 0 To EditGridIn.RowCount - 2
-            strRegName = Convert.ToString(EditGridIn.Rows(x).Cells(0).Value)
+        For x = 0 To EditGrid.RowCount - 2
+            strRegName = Convert.ToString(EditGrid.Rows(x).Cells(0).Value)
             strRegVal = ""
-            If Not EditGridIn.Rows(x).Cells(1).Value Is Nothing Then
-                strRegVal = EditGridIn.Rows(x).Cells(1).Value.ToString()
+            If Not EditGrid.Rows(x).Cells(1).Value Is Nothing Then
+                strRegVal = EditGrid.Rows(x).Cells(1).Value.ToString()
             End If
             If Len(strRegName) > 0 Then
                 ' Port is the key name, so it is not also stored as a value.
@@ -1193,8 +1189,6 @@ Public Class Form1
 
         ' Handle managing rows in the edit grid
         ' Add a right mouse click function so that users can delete a row if necessary.
-
-        Dim textColumn As DataGridTextBoxColumn = New DataGridTextBoxColumn()
 
         ' Allow edit only via the right mouse menu
 
