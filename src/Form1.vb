@@ -153,7 +153,7 @@ Public Class Form1
     Private Function CreateNodes(ByVal vParentNode As System.Windows.Forms.TreeNode, ByVal vRegKey As RegistryKey) As System.Windows.Forms.TreeNode
         'This function recursively creates nodes for our treeview.
         'Visit all the SubKeys on our list
-        Dim blnRetCode As String
+        Dim strDescription As String
         ' Only the direct subkeys of StartReg appear, each as "name" or "name : description".
         ' DrawViewGrid parses that text, so the separator must stay " : ".
         For Each SubKeyName As String In vRegKey.GetSubKeyNames
@@ -164,11 +164,11 @@ Public Class Form1
             'Then recursively call this same function for each SubKey
             Node = CreateNodes(Node, SubKey)
             'Add each node to the Parent Node
-            blnRetCode = GetEntryDescription(SubKeyName)
-            If Len(blnRetCode) = 0 Then
+            strDescription = GetEntryDescription(SubKeyName)
+            If Len(strDescription) = 0 Then
                 vParentNode.Nodes.Add(SubKeyName)
             Else
-                vParentNode.Nodes.Add(SubKeyName & " : " & blnRetCode)
+                vParentNode.Nodes.Add(SubKeyName & " : " & strDescription)
             End If
         Next
         Return vParentNode
@@ -1084,14 +1084,14 @@ Public Class Form1
         '
         ' To test for 32-bit we call this function with parameter N
 
-        Dim TreeViewHolder As RegistryKey
+        Dim RegSubKey As RegistryKey
 
         Dim valueName As String
         For Each strKeyName As String In Registry.LocalMachine.OpenSubKey(StartReg).GetSubKeyNames()
-            TreeViewHolder = Registry.LocalMachine.OpenSubKey(StartReg & strKeyName)
-            For Each valueName In TreeViewHolder.GetValueNames()
+            RegSubKey = Registry.LocalMachine.OpenSubKey(StartReg & strKeyName)
+            For Each valueName In RegSubKey.GetValueNames()
                 If LCase(valueName) = "64bit" Then
-                    If LCase(TreeViewHolder.GetValue(valueName).ToString) = LCase(BitSize) Then
+                    If LCase(RegSubKey.GetValue(valueName).ToString) = LCase(BitSize) Then
                         intRetCodeLocal = 0
                         ' Leaves only the value loop; the check below ends the key loop.
                         Exit For
